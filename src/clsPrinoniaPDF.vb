@@ -33,7 +33,7 @@ Friend Class clsPrinoniaPDF
         Dim crlLista As Org.BouncyCastle.X509.X509CrlParser
         Dim crlDocumento As Org.BouncyCastle.X509.X509Crl
         Dim respuesta As System.Net.HttpWebResponse
-        Dim lista As ArrayList
+        Dim lista As IList(Of Org.BouncyCastle.X509.X509Crl)
         crlLista = New Org.BouncyCastle.X509.X509CrlParser
 
         respuesta = DirectCast(System.Net.WebRequest.Create(strHttpCRL).GetResponse, System.Net.HttpWebResponse)
@@ -175,8 +175,8 @@ Friend Class clsPrinoniaPDF
 
                             'coor.
                             If InStr(strSello, "/") > 0 Then
-                                x = Convert.ToSingle(CDec(strSello.Split("/").GetValue(1)))
-                                y = Convert.ToSingle(Decimal.Negate(CDec(strSello.Split("/").GetValue(2))))
+                                x = System.Convert.ToSingle(CDec(strSello.Split("/").GetValue(1)))
+                                y = System.Convert.ToSingle(Decimal.Negate(CDec(strSello.Split("/").GetValue(2))))
                             Else
                                 Call strDamePosicion(x, y, j, strSello, reader, selloReader.GetPageSize(1), lngMargenIzquierod, lngMargenDerecho, lngMargenSuperior, lngMargenInferior)
                             End If
@@ -209,7 +209,7 @@ Friend Class clsPrinoniaPDF
                     strSello = strSello.Replace("PF#", reader.NumberOfPages - (lngApartirPagina - 1))
                     cajatextoIzq.Text = strSello
                     cajatextoIzq.FontSize = intTamLetra
-                    cajatextoIzq.TextColor = iTextSharp.text.Color.BLUE
+                    cajatextoIzq.TextColor = iTextSharp.text.BaseColor.BLUE
                     cajatextoIzq.Options = PdfFormField.Q_CENTER
                     Select Case intPosicionPag
                         Case 1, 4, 7
@@ -375,7 +375,8 @@ Friend Class clsPrinoniaPDF
         filereader = New PdfReader(strFichero)
 
         stamper = PdfStamper.CreateSignature(filereader, New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write), "\"c, path)
-        Dim store As New Pkcs12Store(New System.IO.FileStream(strFirmarPFX, FileMode.Open, FileAccess.Read), strClaveFirmas.ToCharArray)
+        Dim store As Pkcs12Store = New Pkcs12StoreBuilder().Build()
+        store.Load(New System.IO.FileStream(strFirmarPFX, FileMode.Open, FileAccess.Read), strClaveFirmas.ToCharArray)
         Dim en As System.Collections.IEnumerator = store.Aliases.GetEnumerator
         Dim aux As String = ""
         Dim rect As iTextSharp.text.Rectangle = New iTextSharp.text.Rectangle(50, 50)
@@ -393,7 +394,7 @@ Friend Class clsPrinoniaPDF
 
         appearance = stamper.SignatureAppearance
 
-        appearance.SetCrypto(pk8, chain, Nothing, PdfSignatureAppearance.WINCER_SIGNED)
+        appearance.SetCrypto(pk8, chain, Nothing, PdfSignatureAppearance.WincerSigned)
         appearance.Reason = "Factura Electrónica"
         appearance.Location = "JalvoLin S.L."
 
@@ -505,7 +506,8 @@ Friend Class clsPrinoniaPDF
             stamper = PdfStamper.CreateSignature(filereader, New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write), filereader.PdfVersion, strFicheroTemp)
         End If
 
-        Dim store As New Pkcs12Store(New FileStream(strFirmarPFX, FileMode.Open, FileAccess.Read), strClaveFirmas.ToCharArray())
+        Dim store As Pkcs12Store = New Pkcs12StoreBuilder().Build()
+        store.Load(New FileStream(strFirmarPFX, FileMode.Open, FileAccess.Read), strClaveFirmas.ToCharArray())
         Dim en As System.Collections.IEnumerator = store.Aliases.GetEnumerator()
         Dim aux As String = ""
 
@@ -520,7 +522,7 @@ Friend Class clsPrinoniaPDF
         chain = New X509Certificate() {certificate.Certificate}
 
         appearance = stamper.SignatureAppearance()
-        appearance.SetCrypto(pk8, chain, Nothing, iTextSharp.text.pdf.PdfSignatureAppearance.WINCER_SIGNED)
+        appearance.SetCrypto(pk8, chain, Nothing, iTextSharp.text.pdf.PdfSignatureAppearance.WincerSigned)
         appearance.Reason = strTextoReason
         appearance.Location = strTextoLocation
         If bolCertificar Then
@@ -548,7 +550,8 @@ Friend Class clsPrinoniaPDF
     End Function
 
     Function strFirmarFichero(ByVal strRutaLocal As String, ByVal strFirmarPFX As String) As String
-        Dim store As New Pkcs12Store(New FileStream(strFirmarPFX, FileMode.Open, FileAccess.Read), "<CLAVE_PFX>".ToCharArray)
+        Dim store As Pkcs12Store = New Pkcs12StoreBuilder().Build()
+        store.Load(New FileStream(strFirmarPFX, FileMode.Open, FileAccess.Read), "<CLAVE_PFX>".ToCharArray)
         Dim en As System.Collections.IEnumerator = store.Aliases.GetEnumerator
         Dim aux As String = ""
 
@@ -562,7 +565,7 @@ Friend Class clsPrinoniaPDF
         Dim certificate As Org.BouncyCastle.Pkcs.X509CertificateEntry
 
         certificate = store.GetCertificate(aux)
-        Dim certificado As System.Security.Cryptography.X509Certificates.X509Certificate2 = GetCertificate(True, CStr(certificate.Certificate.IssuerDN.GetValues()(3)))
+        Dim certificado As System.Security.Cryptography.X509Certificates.X509Certificate2 = GetCertificate(True, CStr(certificate.Certificate.IssuerDN.GetValueList()(3)))
 
         Dim signer As New System.Security.Cryptography.Pkcs.CmsSigner(certificado)
         signer.IncludeOption = System.Security.Cryptography.X509Certificates.X509IncludeOption.EndCertOnly
@@ -633,7 +636,7 @@ Friend Class clsPrinoniaPDF
     'strCliente : solo si se desea seleccionar el certficado de un cliente determinado, dejarlo en blanco seleccionara el til¡mo elegido desde cryptoapi.
 
     Private Function getIssuerX509(certificadoX509 As Org.BouncyCastle.X509.X509Certificate, Optional bolRoot As Boolean = True) As X509Certificate
-        Dim certificado As Security.Cryptography.X509Certificates.X509Certificate2 = GetCertificate(bolRoot, CStr(certificadoX509.IssuerDN.GetValues()(3)))
+        Dim certificado As Security.Cryptography.X509Certificates.X509Certificate2 = GetCertificate(bolRoot, CStr(certificadoX509.IssuerDN.GetValueList()(3)))
 
 
         ' Recoger el certificado digital en BouncyCastle.
@@ -659,13 +662,13 @@ Friend Class clsPrinoniaPDF
             rng.GetBytes(bytesNonce)
         End Using
         Dim numero As Org.BouncyCastle.Math.BigInteger = New Org.BouncyCastle.Math.BigInteger(1, bytesNonce)
-        Dim nonce_oid As ArrayList = New ArrayList()
+        Dim nonce_oid As List(Of Org.BouncyCastle.Asn1.DerObjectIdentifier) = New List(Of Org.BouncyCastle.Asn1.DerObjectIdentifier)()
         'numero es el numero que se utiliza para saber si la respuesta es correcta
 
 
         nonce_oid.Add(Org.BouncyCastle.Asn1.Ocsp.OcspObjectIdentifiers.PkixOcspNonce)
 
-        Dim value As ArrayList = New ArrayList()
+        Dim value As List(Of Org.BouncyCastle.Asn1.X509.X509Extension) = New List(Of Org.BouncyCastle.Asn1.X509.X509Extension)()
         value.Add(New Org.BouncyCastle.Asn1.X509.X509Extension(False, New Org.BouncyCastle.Asn1.DerOctetString(numero.ToByteArray())))
         ocspReqGenerator.SetRequestExtensions(New Org.BouncyCastle.Asn1.X509.X509Extensions(nonce_oid, value))
 
@@ -903,7 +906,7 @@ Friend Class clsPrinoniaPDF
         Dim estimatedSize As Integer
         Dim sig As PdfSignature
         Dim dic As PdfDictionary
-        Dim exc As Hashtable
+        Dim exc As System.util.NullValueDictionary(Of PdfName, Integer)
         Dim bufer As Byte()
         Dim bytes As Byte()
         Dim sofStamper As PdfStamper
@@ -949,7 +952,7 @@ Friend Class clsPrinoniaPDF
         '------Optional Method for Signature Appearance Style -------
         '-------------------------------------------------------------------
 
-        sig = New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+        sig = New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
         sig.Date = New PdfDate(appearance.SignDate)
         sig.Name = PdfPKCS7.GetSubjectFields(x509Certificado(0)).GetField("CN")
         If Not appearance.Reason Is Nothing Then
@@ -965,7 +968,7 @@ Friend Class clsPrinoniaPDF
         '----------If specified less than calculated value, pdf file get corrupted or invalid-----------
 
         estimatedSize = 4000
-        exc = New Hashtable()
+        exc = New System.util.NullValueDictionary(Of PdfName, Integer)()
         exc(PdfName.CONTENTS) = estimatedSize * 2 + 2
         appearance.PreClose(exc)
 
@@ -1062,7 +1065,7 @@ Friend Class clsPrinoniaPDF
         '------Optional Method for Signature Appearance Style -------
         '-------------------------------------------------------------------
 
-        sig = New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+        sig = New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
         sig.Date = New PdfDate(appearance.SignDate)
         sig.Name = PdfPKCS7.GetSubjectFields(x509Certificado(0)).GetField("CN")
         If Not appearance.Reason Is Nothing Then
@@ -1173,7 +1176,7 @@ Friend Class clsPrinoniaPDF
         '------Optional Method for Signature Appearance Style -------
         '-------------------------------------------------------------------
 
-        sig = New PdfSignature(PdfName.ADOBE_PPKMS, PdfName.ADBE_PKCS7_SHA1)
+        sig = New PdfSignature(PdfName.AdobePpkms, PdfName.AdbePkcs7Sha1)
         sig.Date = New PdfDate(appearance.SignDate)
         sig.Name = PdfPKCS7.GetSubjectFields(x509Certificado(0)).GetField("CN")
         If Not appearance.Reason Is Nothing Then
@@ -1300,9 +1303,9 @@ Friend Class clsPrinoniaPDF
             'Asignamos el tamaño de página al documento
             Dim Documento As New Document(New Rectangle(sngRectanguloAncho, sngRectanguloAlto), 0, 0, 0, 0)
 
-            Dim fuente As New iTextSharp.text.Paragraph(strVisado, FontFactory.GetFont(itxtFuente, intTamLetra, Color.BLUE))
+            Dim fuente As New iTextSharp.text.Paragraph(strVisado, FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.BLUE))
             Dim Imagen As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(strFichero)
-            Dim cntFecha As New Chunk(vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strFecha, FontFactory.GetFont(itxtFuente, intTamLetra, Color.BLUE))
+            Dim cntFecha As New Chunk(vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strFecha, FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.BLUE))
             Dim destino As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(Documento, New FileStream(strDocumentoDestino, FileMode.Create))
 
             Documento.Open()
@@ -1321,7 +1324,7 @@ Friend Class clsPrinoniaPDF
             Dim cell As PdfPCell
             '  create a new Document
             Dim documentoFecha As New Document(New iTextSharp.text.Rectangle(sngRectanguloAncho + 2, sngRectanguloAlto + 2), 4, 0, 0, 0)
-            Dim par1 As New Paragraph(vbNewLine & vbNewLine & vbNewLine & vbNewLine & vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strFecha, FontFactory.GetFont(itxtFuente, (intTamLetra + 2), Color.BLUE))
+            Dim par1 As New Paragraph(vbNewLine & vbNewLine & vbNewLine & vbNewLine & vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strFecha, FontFactory.GetFont(itxtFuente, (intTamLetra + 2), BaseColor.BLUE))
             ' Create a writer
             Dim writer As PdfWriter = PdfWriter.GetInstance(documentoFecha, New FileStream(strDocumentoDestino & ".FECHA", FileMode.Create))
             documentoFecha.Open()
@@ -1369,10 +1372,10 @@ Friend Class clsPrinoniaPDF
             'Asignamos el tamaño de página al documento
             Dim Documento As New Document(New Rectangle(172, 88), 0, 0, 0, 0)
 
-            Dim fuente As New iTextSharp.text.Paragraph((vbNewLine & vbNewLine & vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "(VISADO DE PRUEBAS)" & vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strVisado), FontFactory.GetFont(itxtFuente, intTamLetra, Color.RED))
+            Dim fuente As New iTextSharp.text.Paragraph((vbNewLine & vbNewLine & vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & "(VISADO DE PRUEBAS)" & vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strVisado), FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.RED))
             Dim Imagen As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(strFichero)
-            Dim cntFecha As New Chunk(vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strFecha, FontFactory.GetFont(itxtFuente, intTamLetra, Color.RED))
-            Dim cntColegiado As New Chunk(vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strColegiado, FontFactory.GetFont(itxtFuente, intTamLetra, Color.RED))
+            Dim cntFecha As New Chunk(vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strFecha, FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.RED))
+            Dim cntColegiado As New Chunk(vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strColegiado, FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.RED))
             Dim destino As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(Documento, New FileStream(strDocumentoDestino, FileMode.Create))
 
             Documento.Open()
@@ -1409,10 +1412,10 @@ Friend Class clsPrinoniaPDF
             'Asignamos el tamaño de página al documento
             Dim Documento As New Document(New Rectangle(172, 88), 0, 0, 0, 0)
 
-            Dim fuente As New iTextSharp.text.Paragraph((vbNewLine & vbNewLine & vbNewLine & vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strVisado), FontFactory.GetFont(itxtFuente, intTamLetra, Color.RED))
+            Dim fuente As New iTextSharp.text.Paragraph((vbNewLine & vbNewLine & vbNewLine & vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strVisado), FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.RED))
             Dim Imagen As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(strFichero)
-            Dim cntFecha As New Chunk(vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strFecha, FontFactory.GetFont(itxtFuente, intTamLetra, Color.RED))
-            Dim cntColegiado As New Chunk(vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strColegiado, FontFactory.GetFont(itxtFuente, intTamLetra, Color.RED))
+            Dim cntFecha As New Chunk(vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strFecha, FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.RED))
+            Dim cntColegiado As New Chunk(vbNewLine & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & strColegiado, FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.RED))
             Dim destino As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(Documento, New FileStream(strDocumentoDestino, FileMode.Create))
 
             Documento.Open()
@@ -1460,7 +1463,7 @@ Friend Class clsPrinoniaPDF
 
                 cajatexto.Text = strTexto
                 cajatexto.FontSize = intTamLetra
-                cajatexto.TextColor = iTextSharp.text.Color.RED
+                cajatexto.TextColor = iTextSharp.text.BaseColor.RED
                 cajatexto.Options = PdfFormField.FF_READ_ONLY
                 cajatexto.Alignment = PdfFormField.Q_LEFT
                 cajatexto.Rotation = reader.GetPageRotation(CInt((strPaginas.Split(","))(CInt(i)))) + intRotacion
@@ -1515,11 +1518,11 @@ Friend Class clsPrinoniaPDF
             'Asignamos el tamaño de página al documento
             Dim Documento As New Document(New Rectangle(180, 96), 0, 0, 0, 0)
 
-            Dim fuente As New iTextSharp.text.Paragraph(G, FontFactory.GetFont(itxtFuente, 3, Color.DARK_GRAY))
+            Dim fuente As New iTextSharp.text.Paragraph(G, FontFactory.GetFont(itxtFuente, 3, BaseColor.DarkGray))
             Dim Imagen As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(strFichero)
-            Dim ctnPri As New Chunk(sPrimeraCol, FontFactory.GetFont(itxtFuente, intTamLetra, Color.DARK_GRAY))
-            Dim cntSeg As New Chunk(sSegundaCol, FontFactory.GetFont(itxtFuente, intTamLetra, Color.DARK_GRAY))
-            Dim cntTer As New Chunk(sTerceraCol, FontFactory.GetFont(itxtFuente, intTamLetra, Color.DARK_GRAY))
+            Dim ctnPri As New Chunk(sPrimeraCol, FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.DarkGray))
+            Dim cntSeg As New Chunk(sSegundaCol, FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.DarkGray))
+            Dim cntTer As New Chunk(sTerceraCol, FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.DarkGray))
             Dim destino As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(Documento, New FileStream(strDocumentoDestino, FileMode.Create))
 
             Documento.Open()
@@ -1586,10 +1589,10 @@ Friend Class clsPrinoniaPDF
             'Asignamos el tamaño de página al documento
             Dim Documento As New Document(New Rectangle(180, 124), 0, 0, 0, 0)
 
-            Dim fuente As New iTextSharp.text.Paragraph(G, FontFactory.GetFont(itxtFuente, 3, Color.DARK_GRAY))
+            Dim fuente As New iTextSharp.text.Paragraph(G, FontFactory.GetFont(itxtFuente, 3, BaseColor.DarkGray))
             Dim Imagen As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(strFichero)
-            Dim ctnPri As New Chunk(sPrimeraCol, FontFactory.GetFont(itxtFuente, intTamLetra + 2, Color.DARK_GRAY))
-            Dim cntSeg As New Chunk(sSegundaCol, FontFactory.GetFont(itxtFuente, intTamLetra, Color.DARK_GRAY))
+            Dim ctnPri As New Chunk(sPrimeraCol, FontFactory.GetFont(itxtFuente, intTamLetra + 2, BaseColor.DarkGray))
+            Dim cntSeg As New Chunk(sSegundaCol, FontFactory.GetFont(itxtFuente, intTamLetra, BaseColor.DarkGray))
 
             Dim destino As iTextSharp.text.pdf.PdfWriter = iTextSharp.text.pdf.PdfWriter.GetInstance(Documento, New FileStream(strDocumentoDestino, FileMode.Create))
 

@@ -78,7 +78,7 @@ Public Class macTSP
         antst = New Asn1EncodableVector()
         tsSeq = aIn.ReadObject()
 
-        antst.Add(New DerSet(tsSeq))
+        antst.Add(New DerSet(CType(tsSeq, Asn1Encodable)))
         ' DER token, a CMS ContentInfo, that SignMsg embeds unchanged.
         Return tsp.TimeStampToken.GetEncoded()
 
@@ -174,7 +174,7 @@ Public Class macTSP
         Dim cmsBytes As Byte() = signedCms.Encode()
 
         Dim signedCms2 As CmsSignedData = New CmsSignedData(cmsBytes)
-        Dim signerInfos As ArrayList = New ArrayList()
+        Dim signerInfos As List(Of SignerInformation) = New List(Of SignerInformation)()
 
 
         For Each signer As SignerInformation In signedCms2.GetSignerInfos().GetSigners()
@@ -192,7 +192,7 @@ Public Class macTSP
             ' hash TimeStamp
             Dim timestampToken As Byte() = GetTimestampToken(strUrl, strUsuario, strPass, hash, strCodPoliza)
 
-            Dim unsignedAttributes As New Hashtable()
+            Dim unsignedAttributes As New Dictionary(Of DerObjectIdentifier, Object)()
 
             Dim unsignedAttribute As Org.BouncyCastle.Asn1.Cms.Attribute
 
@@ -209,16 +209,16 @@ Public Class macTSP
 
             unsignedAttribute = New Org.BouncyCastle.Asn1.Cms.Attribute(New DerObjectIdentifier(ID_TIME_STAMP_TOKEN), unsignedAttributeValues)
 
-            unsignedAttributes.Add(ID_TIME_STAMP_TOKEN, unsignedAttribute)
+            unsignedAttributes.Add(New DerObjectIdentifier(ID_TIME_STAMP_TOKEN), unsignedAttribute)
 
 
-            Dim attrTable As AttributeTable
+            Dim attrTable As Org.BouncyCastle.Asn1.Cms.AttributeTable
 
 
             Dim newSignerInfos As Org.BouncyCastle.Cms.SignerInformation
 
 
-            attrTable = New AttributeTable(unsignedAttributes)
+            attrTable = New Org.BouncyCastle.Asn1.Cms.AttributeTable(unsignedAttributes)
 
 
             ' Replaces the signer's whole unsigned attribute table, leaving the timestamp as the

@@ -913,8 +913,9 @@ Friend Class clsPrinoniaPDF
         Dim sTiempoTemp As String
 
         sTiempoTemp = System.Environment.GetEnvironmentVariable("Temp") & "\" & Guid.NewGuid.ToString & ".PDF"
+        PdfReader.AllowOpenWithFullPermissions = True
         sofReader = New PdfReader(strFichero)
-        sofStamper = PdfStamper.CreateSignature(sofReader, New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write), "\"c, sTiempoTemp, True)
+        sofStamper = PdfStamper.CreateSignature(sofReader, New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write), "\"c, Nothing, True)
 
 
         Dim rectangulo As iTextSharp.text.Rectangle = New iTextSharp.text.Rectangle(50, 50) ' Añado un sello vacio.

@@ -49,7 +49,7 @@ Public Class ZENLARO
         End If
     End Sub
 
-    Private Sub UsuariosToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub UsuariosToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UsuariosToolStripMenuItem.Click
         Dim f As New frmUsuarios
         f.ShowDialog()
     End Sub

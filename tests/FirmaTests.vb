@@ -1,0 +1,57 @@
+Imports System.IO
+Imports System.Security.Cryptography.X509Certificates
+Imports System.Text
+Imports iTextSharp.text.pdf
+Imports Xunit
+
+Public Class FirmaTests
+
+    Private Const ClavePropietario As String = "firmante@colegio.example"
+
+    ' Securizar and FirmarInvisible as ZENLARO.Firmar joins them.
+    Private Shared Sub Firmar(ByVal origen As String, ByVal destino As String)
+        Dim pdf As New Global.ZENLARO.clsPrinoniaPDF
+        pdf.Securizar(origen, destino & ".SELLADO", ClavePropietario, False)
+        pdf.FirmarInvisible(destino & ".SELLADO", destino, "Colegio Profesional de Ejemplo", False)
+        Global.ZENLARO.macFunciones.bolLimpia()
+        File.Delete(destino & ".SELLADO")
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+    End Sub
+
+    <Fact>
+    Public Sub FirmarAseguraElPdfYLoFirmaConElCertificadoDelAlmacen()
+        Dim carpeta As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)).FullName
+        Dim origen As String = Path.Combine(carpeta, "origen.pdf")
+        Dim documento As New iTextSharp.text.Document()
+        PdfWriter.GetInstance(documento, New FileStream(origen, FileMode.Create))
+        documento.Open()
+        documento.Add(New iTextSharp.text.Paragraph("Documento de prueba"))
+        documento.Close()
+
+        Firmar(origen, Path.Combine(carpeta, "destino.pdf"))
+
+        Assert.False(File.Exists(Path.Combine(carpeta, "destino.pdf.SELLADO")))
+        Dim almacen As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+        almacen.Open(OpenFlags.ReadOnly)
+        Dim certificado As X509Certificate2 = almacen.Certificates(0)
+        Using lector As New PdfReader(Path.Combine(carpeta, "destino.pdf"), Encoding.ASCII.GetBytes(ClavePropietario))
+            Assert.True(lector.IsEncrypted())
+            Assert.Equal(-1052, lector.Permissions)
+            Dim nombre As String = lector.AcroFields.GetSignatureNames().Single()
+            Dim firma As PdfPKCS7 = lector.AcroFields.VerifySignature(nombre)
+            Assert.True(firma.Verify())
+            Assert.Equal(certificado.RawData, firma.SigningCertificate.GetEncoded())
+            Assert.Equal("Colegio Profesional de Ejemplo", firma.Reason)
+        End Using
+        Assert.Throws(Of BadPasswordException)(Sub() Call New PdfReader(Path.Combine(carpeta, "destino.pdf"), Encoding.ASCII.GetBytes("otra")).Close())
+    End Sub
+
+    <Fact>
+    Public Sub SinOrigenFallaYNoDejaFicheroSellado()
+        Dim destino As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".pdf")
+        Assert.Throws(Of IOException)(Sub() Firmar("", destino))
+        Assert.False(File.Exists(destino & ".SELLADO"))
+    End Sub
+
+End Class

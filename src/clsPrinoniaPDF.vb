@@ -51,8 +51,10 @@ Friend Class clsPrinoniaPDF
             End If
 
         Catch ex As Exception
-
+            ' A certificate missing from the CRL also lands here; only an unread CRL is remarked.
+            If IsNothing(crlDocumento) Then strObservaciones = "No se ha podido leer la CRL: " & ex.Message
         End Try
+        respuesta.Close()
 
         Try
             If Now() > certificado.NotAfter Then
@@ -341,7 +343,7 @@ Friend Class clsPrinoniaPDF
                     ElseIf intRot = 270 Then
                         lngY = CSng(recCropBox.Left + lngMargenInferior)
                     ElseIf intRot = 180 Then
-                        lngY = lngMargenSuperior
+                        lngY = lngMargenInferior
                     Else
                         lngY = CSng(recCropBox.Bottom + lngMargenInferior)
                     End If
@@ -374,7 +376,7 @@ Friend Class clsPrinoniaPDF
 
         filereader = New PdfReader(strFichero)
 
-        stamper = PdfStamper.CreateSignature(filereader, New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write), "\"c, path)
+        stamper = PdfStamper.CreateSignature(filereader, New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write), ControlChars.NullChar, path)
         Dim store As Pkcs12Store = New Pkcs12StoreBuilder().Build()
         store.Load(New System.IO.FileStream(strFirmarPFX, FileMode.Open, FileAccess.Read), strClaveFirmas.ToCharArray)
         Dim en As System.Collections.IEnumerator = store.Aliases.GetEnumerator
@@ -443,7 +445,7 @@ Friend Class clsPrinoniaPDF
         Dim lngX As Long, lngY As Long
 
         filereader = New PdfReader(strFichero)
-        stamper = New PdfStamper(filereader, New FileStream(strDocumentoDestino, FileMode.Create), "\"c, True)
+        stamper = New PdfStamper(filereader, New FileStream(strDocumentoDestino, FileMode.Create), ControlChars.NullChar, True)
 
         Dim barCode As New BarcodePDF417
         barCode.Options = 257
@@ -464,8 +466,10 @@ Friend Class clsPrinoniaPDF
         Call strDamePosicion(lngX, lngY, intPagina, intPosicion, filereader, rect, lngMargenIzquierod, lngMargenDerecho, lngMargenSuperior, lngMargenInferior)
 
         tmplImg.SetAbsolutePosition(lngX, lngY)
-        tmplImg.ScaleAbsoluteHeight(sinAlto)
-        tmplImg.ScaleAbsoluteWidth(sinAncho)
+        If sinAlto <> 0 And sinAncho <> 0 Then
+            tmplImg.ScaleAbsoluteHeight(sinAlto)
+            tmplImg.ScaleAbsoluteWidth(sinAncho)
+        End If
 
         stamper.GetOverContent(intPagina).AddImage(tmplImg)
         stamper.Close()
@@ -605,7 +609,7 @@ Friend Class clsPrinoniaPDF
 
         If strCliente = "" Then
             Dim columna As System.Security.Cryptography.X509Certificates.X509Certificate2Collection = System.Security.Cryptography.X509Certificates.X509Certificate2UI.SelectFromCollection(coleccionCertificados, "Certificates", "Seleccione un Certificado", System.Security.Cryptography.X509Certificates.X509SelectionFlag.SingleSelection)
-            strCliente = coleccionCertificados.GetEnumerator.Current.FriendlyName
+            coleccionCertificados = columna
         End If
 
         Dim numCertificados As Integer = coleccionCertificados.Count
@@ -676,6 +680,22 @@ Friend Class clsPrinoniaPDF
         generateOCSPRequest = ocspReqGenerator.Generate()
     End Function
 
+    'LA RESPUESTA OCSP HA DE DEVOLVER EL NONCE DE LA PETICION Y VENIR FIRMADA POR LA ENTIDAD O POR UN RESPONDEDOR QUE ELLA CERTIFICA
+    Private Function bolRespuestaOCSPValida(ByVal basicOcspResp As Org.BouncyCastle.Ocsp.BasicOcspResp, ByVal ocspReq As Org.BouncyCastle.Ocsp.OcspReq, ByVal caCertificado As X509Certificate) As Boolean
+        Dim nonce As Org.BouncyCastle.Asn1.Asn1OctetString = basicOcspResp.GetExtensionValue(Org.BouncyCastle.Asn1.Ocsp.OcspObjectIdentifiers.PkixOcspNonce)
+        If IsNothing(nonce) OrElse Not nonce.Equals(ocspReq.GetExtensionValue(Org.BouncyCastle.Asn1.Ocsp.OcspObjectIdentifiers.PkixOcspNonce)) Then Return False
+        If basicOcspResp.Verify(caCertificado.GetPublicKey()) Then Return True
+        For Each respondedor As X509Certificate In basicOcspResp.GetCerts()
+            Try
+                respondedor.Verify(caCertificado.GetPublicKey())
+                respondedor.CheckValidity()
+                If respondedor.GetExtendedKeyUsage().Contains(Org.BouncyCastle.Asn1.X509.KeyPurposeID.id_kp_OCSPSigning) AndAlso basicOcspResp.Verify(respondedor.GetPublicKey()) Then Return True
+            Catch ex As Exception
+            End Try
+        Next
+        Return False
+    End Function
+
     'HACE LA PETICION OCSP A LA ENTIDAD DE CERTIFICACION Y DEVUELVE EL OBJETO RESPUESTA
     Public Function strOCSP(ByVal strFichero As String, ByVal strCampoFirma As String, ByVal strHttpOCST As String, ByVal strURLPEM As String) As String
         Dim reader As PdfReader
@@ -705,6 +725,8 @@ Friend Class clsPrinoniaPDF
         Dim caCertificado As X509Certificate
         Dim pem As Org.BouncyCastle.OpenSsl.PemReader = New Org.BouncyCastle.OpenSsl.PemReader(New StreamReader(http_serv.GetResponseStream()))
         caCertificado = DirectCast(pem.ReadObject(), X509Certificate)
+        ' Each response is closed once read: open ones hold the few connections allowed per host.
+        http_serv.Close()
 
         Dim stream As System.IO.Stream
         Dim s2 As System.Net.HttpWebRequest
@@ -730,17 +752,20 @@ Friend Class clsPrinoniaPDF
 
             response = DirectCast(s2.GetResponse(), System.Net.HttpWebResponse)
             ocspResp = New Org.BouncyCastle.Ocsp.OcspResp(response.GetResponseStream())
+            response.Close()
 
             basicOcspResp = DirectCast(ocspResp.GetResponseObject, Org.BouncyCastle.Ocsp.BasicOcspResp)
 
-            If ocspResp.Status = Org.BouncyCastle.Ocsp.OcspRespGenerator.Successful Then
+            If ocspResp.Status = Org.BouncyCastle.Ocsp.OcspRespGenerator.Successful AndAlso Not bolRespuestaOCSPValida(basicOcspResp, ocspReq, caCertificado) Then
+                strOCSP = strOCSP & vbNewLine & "La respuesta OCSP no es válida."
+            ElseIf ocspResp.Status = Org.BouncyCastle.Ocsp.OcspRespGenerator.Successful Then
                 ' miro si mi certificado está revocado.
                 Dim respuestas() As Org.BouncyCastle.Ocsp.SingleResp = basicOcspResp.Responses
                 If IsNothing(respuestas(0).GetCertStatus) Then
                     strOCSP = "Está OK"
                 Else
                     Try
-                        If pk.SignDate > DirectCast(respuestas(0).GetCertStatus, Org.BouncyCastle.Ocsp.RevokedStatus).RevocationTime Then
+                        If pk.SignDate < DirectCast(respuestas(0).GetCertStatus, Org.BouncyCastle.Ocsp.RevokedStatus).RevocationTime Then
                             strOCSP = strOCSP & vbNewLine & "La firma ha sido revocada el " & DirectCast(respuestas(0).GetCertStatus, Org.BouncyCastle.Ocsp.RevokedStatus).RevocationTime & ", pero el documento se firmo el " & pk.SignDate & "."
                         Else
                             strOCSP = strOCSP & vbNewLine & "El documento ha sido firmado con una firma REVOCADA el " & DirectCast(respuestas(0).GetCertStatus, Org.BouncyCastle.Ocsp.RevokedStatus).RevocationTime & ". " _
@@ -915,7 +940,9 @@ Friend Class clsPrinoniaPDF
         sTiempoTemp = System.Environment.GetEnvironmentVariable("Temp") & "\" & Guid.NewGuid.ToString & ".PDF"
         PdfReader.AllowOpenWithFullPermissions = True
         sofReader = New PdfReader(strFichero)
-        sofStamper = PdfStamper.CreateSignature(sofReader, New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write), "\"c, Nothing, True)
+        ' The library leaves the destination open after signing, so it is closed below.
+        Dim fsDestino As New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write)
+        sofStamper = PdfStamper.CreateSignature(sofReader, fsDestino, ControlChars.NullChar, Nothing, True)
 
 
         Dim rectangulo As iTextSharp.text.Rectangle = New iTextSharp.text.Rectangle(50, 50) ' Añado un sello vacio.
@@ -1001,6 +1028,7 @@ Friend Class clsPrinoniaPDF
 
         dic.Put(PdfName.CONTENTS, New PdfString(outc).SetHexWriting(True))
         appearance.Close(dic)
+        fsDestino.Close()
         If System.IO.File.Exists(sTiempoTemp) Then System.IO.File.Delete(sTiempoTemp)
         '==========================================================
         '==================  FIRMADO FIRMA INVISIBLE ===============
@@ -1020,7 +1048,7 @@ Friend Class clsPrinoniaPDF
         Dim estimatedSize As Integer
         Dim sig As PdfSignature
         Dim dic As PdfDictionary
-        Dim exc As Dictionary(Of PdfName, Integer)
+        Dim exc As System.util.NullValueDictionary(Of PdfName, Integer)
         Dim bufer As Byte()
         Dim bytes As Byte()
         Dim sofStamper As PdfStamper
@@ -1028,7 +1056,9 @@ Friend Class clsPrinoniaPDF
 
         sTiempoTemp = System.Environment.GetEnvironmentVariable("Temp") & "\" & Guid.NewGuid.ToString & ".PDF"
         sofReader = New PdfReader(strFichero)
-        sofStamper = PdfStamper.CreateSignature(sofReader, New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write), "\"c, sTiempoTemp)
+        ' The library leaves the destination open after signing, so it is closed below.
+        Dim fsDestino As New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write)
+        sofStamper = PdfStamper.CreateSignature(sofReader, fsDestino, ControlChars.NullChar, Nothing)
 
 
         Dim rectangulo As iTextSharp.text.Rectangle = New iTextSharp.text.Rectangle(50, 50) ' Añado un sello vacio.
@@ -1082,8 +1112,9 @@ Friend Class clsPrinoniaPDF
         '----------If specified less than calculated value, pdf file get corrupted or invalid-----------
 
         estimatedSize = 4000
-        exc = New Dictionary(Of PdfName, Integer)()
+        exc = New System.util.NullValueDictionary(Of PdfName, Integer)()
         exc(PdfName.CONTENTS) = estimatedSize * 2 + 2
+        appearance.PreClose(exc)
 
         '-------------------------------------------------
         '----Calcular el resumen del documento-----
@@ -1113,6 +1144,7 @@ Friend Class clsPrinoniaPDF
 
         dic.Put(PdfName.CONTENTS, New PdfString(outc).SetHexWriting(True))
         appearance.Close(dic)
+        fsDestino.Close()
         If System.IO.File.Exists(sTiempoTemp) Then System.IO.File.Delete(sTiempoTemp)
         '==========================================================
         '==================  FIRMADO FIRMA INVISIBLE ===============
@@ -1139,7 +1171,9 @@ Friend Class clsPrinoniaPDF
 
         sTiempoTemp = System.Environment.GetEnvironmentVariable("Temp") & "\" & Guid.NewGuid.ToString & ".PDF"
         sofReader = New PdfReader(strFichero)
-        sofStamper = PdfStamper.CreateSignature(sofReader, New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write), "\"c, sTiempoTemp)
+        ' The library leaves the destination open after signing, so it is closed below.
+        Dim fsDestino As New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write)
+        sofStamper = PdfStamper.CreateSignature(sofReader, fsDestino, ControlChars.NullChar, Nothing)
 
 
         Dim rectangulo As iTextSharp.text.Rectangle = New iTextSharp.text.Rectangle(50, 50) ' Añado un sello vacio.
@@ -1190,6 +1224,9 @@ Friend Class clsPrinoniaPDF
         appearance.CryptoDictionary = sig
 
         estimatedSize = 4000
+        Dim exc As New System.util.NullValueDictionary(Of PdfName, Integer)()
+        exc(PdfName.CONTENTS) = estimatedSize * 2 + 2
+        appearance.PreClose(exc)
 
         '-------------------------------------------------
         '----Calcular el resumen del documento-----
@@ -1219,6 +1256,7 @@ Friend Class clsPrinoniaPDF
 
         dic.Put(PdfName.CONTENTS, New PdfString(outc).SetHexWriting(True))
         appearance.Close(dic)
+        fsDestino.Close()
         If System.IO.File.Exists(sTiempoTemp) Then System.IO.File.Delete(sTiempoTemp)
         '==========================================================
         '==================  FIRMADO FIRMA INVISIBLE ===============
@@ -1237,6 +1275,8 @@ Friend Class clsPrinoniaPDF
         Dim caCertificado As X509Certificate
         Dim pem As Org.BouncyCastle.OpenSsl.PemReader = New Org.BouncyCastle.OpenSsl.PemReader(New StreamReader(http_serv.GetResponseStream()))
         caCertificado = DirectCast(pem.ReadObject(), X509Certificate)
+        ' Each response is closed once read: open ones hold the few connections allowed per host.
+        http_serv.Close()
 
         Dim stream As System.IO.Stream
         Dim s2 As System.Net.HttpWebRequest
@@ -1262,18 +1302,21 @@ Friend Class clsPrinoniaPDF
 
             response = DirectCast(s2.GetResponse(), System.Net.HttpWebResponse)
             ocspResp = New Org.BouncyCastle.Ocsp.OcspResp(response.GetResponseStream())
+            response.Close()
 
             basicOcspResp = DirectCast(ocspResp.GetResponseObject, Org.BouncyCastle.Ocsp.BasicOcspResp)
 
-            If ocspResp.Status = Org.BouncyCastle.Ocsp.OcspRespGenerator.Successful Then
+            If ocspResp.Status = Org.BouncyCastle.Ocsp.OcspRespGenerator.Successful AndAlso Not bolRespuestaOCSPValida(basicOcspResp, ocspReq, caCertificado) Then
+                strOCSP = strOCSP & vbNewLine & "La respuesta OCSP no es válida."
+            ElseIf ocspResp.Status = Org.BouncyCastle.Ocsp.OcspRespGenerator.Successful Then
                 ' miro si mi certificado está revocado.
                 Dim respuestas() As Org.BouncyCastle.Ocsp.SingleResp = basicOcspResp.Responses
                 If IsNothing(respuestas(0).GetCertStatus) Then
                     strOCSP = "Está OK"
                 Else
                     Try
-                        If certificado.NotAfter > DirectCast(respuestas(0).GetCertStatus, Org.BouncyCastle.Ocsp.RevokedStatus).RevocationTime Then
-                            strOCSP = strOCSP & vbNewLine & "La firma ha sido revocada el " & DirectCast(respuestas(0).GetCertStatus, Org.BouncyCastle.Ocsp.RevokedStatus).RevocationTime & ", pero el documento se firmo el " & certificado.NotAfter & "."
+                        If Now < DirectCast(respuestas(0).GetCertStatus, Org.BouncyCastle.Ocsp.RevokedStatus).RevocationTime Then
+                            strOCSP = strOCSP & vbNewLine & "La firma ha sido revocada el " & DirectCast(respuestas(0).GetCertStatus, Org.BouncyCastle.Ocsp.RevokedStatus).RevocationTime & ", pero el documento se firmo el " & Now & "."
                         Else
                             strOCSP = strOCSP & vbNewLine & "El documento ha sido firmado con una firma REVOCADA el " & DirectCast(respuestas(0).GetCertStatus, Org.BouncyCastle.Ocsp.RevokedStatus).RevocationTime & ". " _
                                 & vbNewLine & DirectCast(respuestas(0).GetCertStatus, Org.BouncyCastle.Ocsp.RevokedStatus).RevocationReason
@@ -1450,7 +1493,7 @@ Friend Class clsPrinoniaPDF
 
             encoding = New ASCIIEncoding
             reader = New PdfReader(strFichero)
-            stamper = New PdfStamper(reader, New FileStream(strDocumentoDestino, FileMode.Create), "\"c)
+            stamper = New PdfStamper(reader, New FileStream(strDocumentoDestino, FileMode.Create), ControlChars.NullChar)
             reader.Close()
 
             ' ANIADIR TODAS LAS PÁGINAS DE TEXTO QUE OCUPE.

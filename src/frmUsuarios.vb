@@ -34,8 +34,9 @@ Public Class frmUsuarios
         If IsNothing(rwUsuario) Then rwUsuario = Tbl.NewRow
         rwUsuario.Item("Usuario") = txtUsuario.Text.ToUpper.Trim
         ' The hash is taken from the trimmed text, and any single quote in it is doubled before
-        ' storing.
-        rwUsuario.Item("Clave") = Replace(macFunciones.CalcularHash(txtClave.Text.Trim), "'", "''")
+        ' storing; an empty key is stored as "", so the file keeps its Clave column. A key left as
+        ' the selected row showed it is that row's stored hash and is kept.
+        If rwUsuario.RowState = DataRowState.Detached OrElse txtClave.Text <> rwUsuario.Item("Clave").ToString Then rwUsuario.Item("Clave") = macFunciones.CalcularHash(txtClave.Text.Trim).Replace("'", "''")
         rwUsuario.Item("Nombre") = txtNombre.Text
         ' A date from the box is kept only when it parses; otherwise the current time is used.
         rwUsuario.Item("FechaAlta") = IIf(IsDate(txtFecha.Text), txtFecha.Text, Now())
@@ -44,11 +45,11 @@ Public Class frmUsuarios
         rwUsuario.Item("eMail") = IIf(chkAdministrador.Checked, "@", "")
 
         ' A Detached row is new and gets added before writing. A row found in the file is written
-        ' only while its state is Added; in any other state the file is left as it was.
+        ' whatever its state.
         If rwUsuario.RowState = DataRowState.Detached Then
             Tbl.Rows.Add(rwUsuario)
             dsConfig.WriteXml(New FileInfo(Application.ExecutablePath).DirectoryName & "\Configuracion.xml")
-        ElseIf rwUsuario.RowState = DataRowState.Added Then
+        Else
             dsConfig.WriteXml(New FileInfo(Application.ExecutablePath).DirectoryName & "\Configuracion.xml")
         End If
         CargaGrid()
@@ -67,12 +68,14 @@ Public Class frmUsuarios
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        If IsNothing(dsConfig.Tables("tblUsuarios")) Then Exit Sub
         For i = 0 To dsConfig.Tables("tblUsuarios").Rows.Count - 1
             Try : If dsConfig.Tables("tblUsuarios").Rows(i).Item("Usuario").ToString.ToUpper = txtUsuario.Text.ToUpper.Trim Then
                     dsConfig.Tables("tblUsuarios").Rows(i).Delete()
                     dsConfig.WriteXml(New FileInfo(Application.ExecutablePath).DirectoryName & "\Configuracion.xml")
                     CargaGrid()
-                End If : Catch ex As Exception : End Try
+                    Exit For
+                End If : Catch ex As Exception : MsgBox("Error en la operación: " & vbCrLf & ex.Message, MsgBoxStyle.Critical) : End Try
         Next
     End Sub
 

@@ -27,6 +27,10 @@ Partial Class wfLogin
         Me.Button1 = New System.Windows.Forms.Button
         Me.btnLogin = New System.Windows.Forms.Button
         Me.PictureBox2 = New System.Windows.Forms.PictureBox
+        Me.Label2 = New System.Windows.Forms.Label
+        Me.txtUsuario = New System.Windows.Forms.TextBox
+        Me.Label3 = New System.Windows.Forms.Label
+        Me.txtclave = New System.Windows.Forms.TextBox
         CType(Me.PictureBox2, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
@@ -80,6 +84,37 @@ Partial Class wfLogin
         Me.PictureBox2.TabIndex = 22
         Me.PictureBox2.TabStop = False
         '
+        'Label2
+        '
+        Me.Label2.AutoSize = True
+        Me.Label2.Location = New System.Drawing.Point(12, 177)
+        Me.Label2.Name = "Label2"
+        Me.Label2.TabIndex = 23
+        Me.Label2.Text = "Usuario :"
+        '
+        'txtUsuario
+        '
+        Me.txtUsuario.Location = New System.Drawing.Point(70, 174)
+        Me.txtUsuario.Name = "txtUsuario"
+        Me.txtUsuario.Size = New System.Drawing.Size(120, 20)
+        Me.txtUsuario.TabIndex = 0
+        '
+        'Label3
+        '
+        Me.Label3.AutoSize = True
+        Me.Label3.Location = New System.Drawing.Point(350, 177)
+        Me.Label3.Name = "Label3"
+        Me.Label3.TabIndex = 24
+        Me.Label3.Text = "Clave :"
+        '
+        'txtclave
+        '
+        Me.txtclave.Location = New System.Drawing.Point(400, 174)
+        Me.txtclave.Name = "txtclave"
+        Me.txtclave.Size = New System.Drawing.Size(120, 20)
+        Me.txtclave.TabIndex = 1
+        Me.txtclave.UseSystemPasswordChar = True
+        '
         'wfLogin
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
@@ -91,6 +126,10 @@ Partial Class wfLogin
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.btnLogin)
         Me.Controls.Add(Me.PictureBox2)
+        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.txtUsuario)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.txtclave)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.Name = "wfLogin"
         Me.ShowInTaskbar = False
@@ -100,10 +139,15 @@ Partial Class wfLogin
         Me.TransparencyKey = System.Drawing.Color.Lime
         CType(Me.PictureBox2, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
+        Me.PerformLayout()
 
     End Sub
     Friend WithEvents btnLogin As System.Windows.Forms.Button
     Friend WithEvents Button1 As System.Windows.Forms.Button
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents PictureBox2 As System.Windows.Forms.PictureBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents txtUsuario As System.Windows.Forms.TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents txtclave As System.Windows.Forms.TextBox
 End Class

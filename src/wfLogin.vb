@@ -14,6 +14,23 @@ Public Class wfLogin
     End Sub
 
     Private Sub btnLogin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLogin.Click
+        Dim dsConfig As New DataSet
+        Dim rwUsuario As DataRow = Nothing
+        dsConfig.ReadXml(New IO.FileInfo(Application.ExecutablePath).DirectoryName & "\Configuracion.xml")
+        ' The user and key are checked against Configuracion.xml as frmUsuarios stores them. While
+        ' it keeps no user, access stays open so that the first one can be added.
+        If IsNothing(dsConfig.Tables("tblUsuarios")) = False AndAlso dsConfig.Tables("tblUsuarios").Rows.Count > 0 Then
+            For Each rw As DataRow In dsConfig.Tables("tblUsuarios").Rows
+                If rw.Item("Usuario").ToString = txtUsuario.Text.ToUpper.Trim AndAlso rw.Item("Clave").ToString = Replace(macFunciones.CalcularHash(txtclave.Text.Trim), "'", "''") Then rwUsuario = rw
+            Next
+            If IsNothing(rwUsuario) Then
+                MsgBox("Usuario o clave incorrectos.", MsgBoxStyle.Critical)
+                Exit Sub
+            End If
+            strUsuario = rwUsuario.Item("Usuario")
+            strNombre = rwUsuario.Item("Nombre").ToString
+            bolAdmin = InStr(rwUsuario.Item("eMail").ToString, "@") > 0
+        End If
         Dim f As New ZENLARO
 
         f.Show()
@@ -21,7 +38,7 @@ Public Class wfLogin
 
     End Sub
 
-    Private Sub txtclave_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub txtclave_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtclave.KeyDown
         If e.KeyData = Keys.Enter Then
             ' Pressing Enter behaves like clicking ACCEDER.
             btnLogin_Click(btnLogin, Nothing)

@@ -19,15 +19,22 @@ Public Class FirmaTests
         GC.WaitForPendingFinalizers()
     End Sub
 
-    <Fact>
-    Public Sub FirmarAseguraElPdfYLoFirmaConElCertificadoDelAlmacen()
-        Dim carpeta As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)).FullName
+    ' A one-page PDF 1.7 in a fresh folder.
+    Friend Shared Function PdfDePrueba(ByRef carpeta As String) As String
+        carpeta = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)).FullName
         Dim origen As String = Path.Combine(carpeta, "origen.pdf")
         Dim documento As New iTextSharp.text.Document()
-        PdfWriter.GetInstance(documento, New FileStream(origen, FileMode.Create))
+        PdfWriter.GetInstance(documento, New FileStream(origen, FileMode.Create)).PdfVersion = PdfWriter.VERSION_1_7
         documento.Open()
         documento.Add(New iTextSharp.text.Paragraph("Documento de prueba"))
         documento.Close()
+        Return origen
+    End Function
+
+    <Fact>
+    Public Sub FirmarAseguraElPdfYLoFirmaConElCertificadoDelAlmacen()
+        Dim carpeta As String = Nothing
+        Dim origen As String = PdfDePrueba(carpeta)
 
         Firmar(origen, Path.Combine(carpeta, "destino.pdf"))
 
@@ -45,6 +52,44 @@ Public Class FirmaTests
             Assert.Equal("Colegio Profesional de Ejemplo", firma.Reason)
         End Using
         Assert.Throws(Of BadPasswordException)(Sub() Call New PdfReader(Path.Combine(carpeta, "destino.pdf"), Encoding.ASCII.GetBytes("otra")).Close())
+    End Sub
+
+    <Fact>
+    Public Sub LasOtrasVariantesInvisiblesTambienFirmanElPdf()
+        Dim carpeta As String = Nothing
+        Dim origen As String = PdfDePrueba(carpeta)
+        Dim pdf As New Global.ZENLARO.clsPrinoniaPDF
+        pdf.FirmarInvisibleAlbert(origen, Path.Combine(carpeta, "albert.pdf"), "Prueba", False)
+        pdf.FirmarInvisibleAntDeAlbert(origen, Path.Combine(carpeta, "anterior.pdf"), "Prueba", False)
+        For Each firmado As String In {"albert.pdf", "anterior.pdf"}
+            Using lector As New PdfReader(Path.Combine(carpeta, firmado))
+                Assert.True(lector.AcroFields.VerifySignature(lector.AcroFields.GetSignatureNames().Single()).Verify())
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub GetCertificateSinClienteDevuelveElCertificadoElegido()
+        Dim almacen As New X509Store(StoreName.My, StoreLocation.CurrentUser)
+        almacen.Open(OpenFlags.ReadOnly)
+        Assert.Equal(almacen.Certificates(0).Thumbprint, Global.ZENLARO.clsPrinoniaPDF.GetCertificate(False).Thumbprint)
+    End Sub
+
+    <Fact>
+    Public Sub CodPuntosSinTamanoDejaElCodigoASuTamano()
+        Dim carpeta As String = Nothing
+        Dim origen As String = PdfDePrueba(carpeta)
+        Dim codigo As iTextSharp.text.Image = New Global.ZENLARO.clsPrinoniaPDF().codPuntos(origen, "Código de prueba", Path.Combine(carpeta, "codigo.pdf"))
+        Assert.True(codigo.ScaledWidth > 0 AndAlso codigo.ScaledHeight > 0)
+    End Sub
+
+    <Fact>
+    Public Sub TextoEnPdfConservaLaVersionDelOrigen()
+        Dim carpeta As String = Nothing
+        Dim origen As String = PdfDePrueba(carpeta)
+        Dim destino As String = Path.Combine(carpeta, "texto.pdf")
+        Assert.Null(New Global.ZENLARO.clsPrinoniaPDF().strTextoEnPDF("Texto", origen, destino, 8, "Helvetica", 0, "1"))
+        Assert.Equal(File.ReadAllBytes(origen).Take(8), File.ReadAllBytes(destino).Take(8))
     End Sub
 
     <Fact>

@@ -56,9 +56,29 @@ Public Class UsuariosTests
         ventana.grUsuarios.CurrentCell = ventana.grUsuarios.Rows(1).Cells(0)
         Assert.Equal("LUIS", ventana.txtUsuario.Text)
         Assert.Equal("Luis Gil", ventana.txtNombre.Text)
+        ' Saving the selected row without retyping its key keeps the stored key.
+        ventana.btnOk.PerformClick()
+        Assert.Equal(Global.ZENLARO.macFunciones.CalcularHash("clave2"), Usuarios().Rows(1)("Clave"))
         ventana.Button1.PerformClick()
         Assert.Equal({"ANA"}, Usuarios().Rows.Cast(Of DataRow).Select(Function(r) r("Usuario").ToString()))
         Assert.Equal(1, ventana.grUsuarios.Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub UnUsuarioSinClaveNoImpideGuardarOtros()
+        Guardar("luis", "", "Luis Gil", False)
+        Guardar("ana", "clave1", "Ana Pérez", False)
+        Assert.Equal({"LUIS", "ANA"}, Usuarios().Rows.Cast(Of DataRow).Select(Function(r) r("Usuario").ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub EliminarSinTablaDeUsuariosNoFalla()
+        File.WriteAllText(fichero, "<NewDataSet />")
+        Using otra As New Global.ZENLARO.frmUsuarios
+            otra.Show()
+            otra.txtUsuario.Text = "ana"
+            otra.Button1.PerformClick()
+        End Using
     End Sub
 
     <Fact>

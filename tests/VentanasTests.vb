@@ -3,6 +3,13 @@ Imports Xunit
 
 Public Class VentanasTests
 
+    ' The program keeps Configuracion.xml beside its executable: here, the test host.
+    Private ReadOnly fichero As String = IO.Path.Combine(IO.Path.GetDirectoryName(Application.ExecutablePath), "Configuracion.xml")
+
+    Public Sub New()
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Configuracion.xml"), fichero, True)
+    End Sub
+
     <Fact>
     Public Sub AccederAbreLaVentanaDeFirmaYCierraLaBienvenida()
         Dim bienvenida As New Global.ZENLARO.wfLogin
@@ -13,6 +20,37 @@ Public Class VentanasTests
         Assert.True(firma.Visible)
         Assert.Equal("Usuarios", firma.UsuariosToolStripMenuItem.Text)
         firma.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ConUsuariosGuardadosAccederPideSuUsuarioYClave()
+        Dim ds As New DataSet
+        ds.ReadXml(fichero)
+        ds.Tables("tblUsuarios").Rows.Add("ANA", Global.ZENLARO.macFunciones.CalcularHash("clave1"), "Ana Pérez", Now.ToShortDateString, "@")
+        ds.WriteXml(fichero)
+        ' A wrong key shows a message, which the timer closes, and the welcome window stays.
+        Dim bienvenida As New Global.ZENLARO.wfLogin
+        bienvenida.Show()
+        bienvenida.txtUsuario.Text = "ana"
+        bienvenida.txtclave.Text = "otra"
+        Dim cerrarMensaje As New Timer With {.Interval = 300}
+        AddHandler cerrarMensaje.Tick, Sub() SendKeys.Send("{ENTER}")
+        cerrarMensaje.Start()
+        bienvenida.btnLogin.PerformClick()
+        cerrarMensaje.Stop()
+        Assert.False(bienvenida.IsDisposed)
+        Assert.Empty(Application.OpenForms.OfType(Of Global.ZENLARO.ZENLARO)())
+        bienvenida.Dispose()
+
+        bienvenida = New Global.ZENLARO.wfLogin
+        bienvenida.Show()
+        bienvenida.txtUsuario.Text = "ana"
+        bienvenida.txtclave.Text = " clave1 "
+        bienvenida.btnLogin.PerformClick()
+        Assert.True(bienvenida.IsDisposed)
+        Assert.Equal("ANA", Global.ZENLARO.macFunciones.strUsuario)
+        Assert.True(Global.ZENLARO.macFunciones.bolAdmin)
+        Application.OpenForms.OfType(Of Global.ZENLARO.ZENLARO)().Single().Close()
     End Sub
 
     <Fact>

@@ -191,6 +191,7 @@ Public Class macTSP
 
             ' hash TimeStamp
             Dim timestampToken As Byte() = GetTimestampToken(strUrl, strUsuario, strPass, hash, strCodPoliza)
+            If IsNothing(timestampToken) Then Throw New Exception("The TSA granted no timestamp token.")
 
             Dim unsignedAttributes As New Dictionary(Of DerObjectIdentifier, Object)()
 

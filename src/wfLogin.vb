@@ -21,7 +21,7 @@ Public Class wfLogin
         ' it keeps no user, access stays open so that the first one can be added.
         If IsNothing(dsConfig.Tables("tblUsuarios")) = False AndAlso dsConfig.Tables("tblUsuarios").Rows.Count > 0 Then
             For Each rw As DataRow In dsConfig.Tables("tblUsuarios").Rows
-                If rw.Item("Usuario").ToString = txtUsuario.Text.ToUpper.Trim AndAlso rw.Item("Clave").ToString = Replace(macFunciones.CalcularHash(txtclave.Text.Trim), "'", "''") Then rwUsuario = rw
+                If rw.Item("Usuario").ToString = txtUsuario.Text.ToUpper.Trim AndAlso rw.Item("Clave").ToString = macFunciones.CalcularHash(txtclave.Text.Trim).Replace("'", "''") Then rwUsuario = rw
             Next
             If IsNothing(rwUsuario) Then
                 MsgBox("Usuario o clave incorrectos.", MsgBoxStyle.Critical)

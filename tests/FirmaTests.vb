@@ -39,9 +39,7 @@ Public Class FirmaTests
         Firmar(origen, Path.Combine(carpeta, "destino.pdf"))
 
         Assert.False(File.Exists(Path.Combine(carpeta, "destino.pdf.SELLADO")))
-        Dim almacen As New X509Store(StoreName.My, StoreLocation.CurrentUser)
-        almacen.Open(OpenFlags.ReadOnly)
-        Dim certificado As X509Certificate2 = almacen.Certificates(0)
+        Dim certificado As X509Certificate2 = MacTspTests.Certificado()
         Using lector As New PdfReader(Path.Combine(carpeta, "destino.pdf"), Encoding.ASCII.GetBytes(ClavePropietario))
             Assert.True(lector.IsEncrypted())
             Assert.Equal(-1052, lector.Permissions)
@@ -70,9 +68,7 @@ Public Class FirmaTests
 
     <Fact>
     Public Sub GetCertificateSinClienteDevuelveElCertificadoElegido()
-        Dim almacen As New X509Store(StoreName.My, StoreLocation.CurrentUser)
-        almacen.Open(OpenFlags.ReadOnly)
-        Assert.Equal(almacen.Certificates(0).Thumbprint, Global.ZENLARO.clsPrinoniaPDF.GetCertificate(False).Thumbprint)
+        Assert.Equal(MacTspTests.Certificado().Thumbprint, Global.ZENLARO.clsPrinoniaPDF.GetCertificate(False).Thumbprint)
     End Sub
 
     <Fact>

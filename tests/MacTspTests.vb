@@ -10,12 +10,17 @@ Imports macTSP = ZENLARO.macTimeStamp.macTimeStamp.macTSP
 
 Public Class MacTspTests
 
-    ' Starts the TSA stub on a free loopback port and hands its URL to the test.
-    Private Shared Sub ConTsa(ByVal prueba As Action(Of String), ParamArray credenciales As String())
+    ' A URL on a free loopback port, ending in ruta.
+    Friend Shared Function UrlLibre(ByVal ruta As String) As String
         Dim libre As New TcpListener(IPAddress.Loopback, 0)
         libre.Start()
-        Dim url As String = "http://127.0.0.1:" & CType(libre.LocalEndpoint, IPEndPoint).Port & "/tsa/"
+        UrlLibre = "http://127.0.0.1:" & CType(libre.LocalEndpoint, IPEndPoint).Port & ruta
         libre.Stop()
+    End Function
+
+    ' Starts the TSA stub on a free loopback port and hands its URL to the test.
+    Private Shared Sub ConTsa(ByVal prueba As Action(Of String), ParamArray credenciales As String())
+        Dim url As String = UrlLibre("/tsa/")
         Dim inicio As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TsaStub.exe") & """ " & url & " " & String.Join(" ", credenciales))
         inicio.UseShellExecute = False
         inicio.RedirectStandardOutput = True
@@ -29,7 +34,8 @@ Public Class MacTspTests
         End Using
     End Sub
 
-    Private Shared Function Certificado() As X509Certificate2
+    ' The signing certificate that tests/run.sh puts in the current user's "My" store.
+    Friend Shared Function Certificado() As X509Certificate2
         Dim almacen As New X509Store(StoreName.My, StoreLocation.CurrentUser)
         almacen.Open(OpenFlags.ReadOnly)
         Return almacen.Certificates(0)

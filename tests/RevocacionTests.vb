@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports Org.BouncyCastle.Asn1.X509
 Imports Org.BouncyCastle.Crypto
 Imports Org.BouncyCastle.Crypto.Generators
@@ -33,10 +32,7 @@ Public Class RevocacionTests
 
     ' Answers each request on a free loopback port with responder(path, body), and hands the URL to the test.
     Private Shared Sub ConServidor(ByVal responder As Func(Of String, Byte(), Byte()), ByVal prueba As Action(Of String))
-        Dim libre As New TcpListener(IPAddress.Loopback, 0)
-        libre.Start()
-        Dim url As String = "http://127.0.0.1:" & CType(libre.LocalEndpoint, IPEndPoint).Port & "/"
-        libre.Stop()
+        Dim url As String = MacTspTests.UrlLibre("/")
         Dim servidor As New HttpListener()
         servidor.Prefixes.Add(url)
         servidor.Start()

@@ -6,7 +6,7 @@ Public Class UsuariosTests
     Implements IDisposable
 
     ' The program keeps Configuracion.xml beside its executable: here, the test host.
-    Private ReadOnly fichero As String = Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "Configuracion.xml")
+    Friend Shared ReadOnly fichero As String = Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "Configuracion.xml")
     Private ReadOnly ventana As New Global.ZENLARO.frmUsuarios
 
     Public Sub New()

@@ -3,8 +3,7 @@ Imports Xunit
 
 Public Class VentanasTests
 
-    ' The program keeps Configuracion.xml beside its executable: here, the test host.
-    Private ReadOnly fichero As String = IO.Path.Combine(IO.Path.GetDirectoryName(Application.ExecutablePath), "Configuracion.xml")
+    Private ReadOnly fichero As String = UsuariosTests.fichero
 
     Public Sub New()
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Configuracion.xml"), fichero, True)

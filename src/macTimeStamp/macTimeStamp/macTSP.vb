@@ -34,9 +34,6 @@ Public Class macTSP
         Dim imp As Byte()
         Dim tok As Byte()
         Dim tst As TimeStampToken
-        Dim tstInfo As TimeStampTokenInfo
-        Dim tsSeq As Asn1Sequence
-        Dim antst As Asn1EncodableVector
         Dim fi As PkiFailureInfo
         Dim state As Integer
         'Generate TSA request
@@ -71,14 +68,6 @@ Public Class macTSP
         If (IsNothing(tst)) Then
             Return Nothing
         End If
-        tstInfo = tsp.TimeStampToken.TimeStampInfo
-
-        Dim aIn As Asn1InputStream
-        aIn = New Asn1InputStream(tsp.TimeStampToken.GetEncoded())
-        antst = New Asn1EncodableVector()
-        tsSeq = aIn.ReadObject()
-
-        antst.Add(New DerSet(CType(tsSeq, Asn1Encodable)))
         ' DER token, a CMS ContentInfo, that SignMsg embeds unchanged.
         Return tsp.TimeStampToken.GetEncoded()
 
@@ -244,14 +233,6 @@ Public Class macTSP
         Dim signedData As CmsSignedData = CmsSignedData.ReplaceSigners(signedCms2, collectionSignerInfos)
 
         Return signedData.GetEncoded()
-
-    End Function
-
-    Private Shared Function InlineAssignHelper(Of T)(ByRef target As T, ByVal value As T) As T
-
-        target = value
-
-        Return value
 
     End Function
 

@@ -608,8 +608,7 @@ Friend Class clsPrinoniaPDF
         Dim certificado As System.Security.Cryptography.X509Certificates.X509Certificate2 = Nothing
 
         If strCliente = "" Then
-            Dim columna As System.Security.Cryptography.X509Certificates.X509Certificate2Collection = System.Security.Cryptography.X509Certificates.X509Certificate2UI.SelectFromCollection(coleccionCertificados, "Certificates", "Seleccione un Certificado", System.Security.Cryptography.X509Certificates.X509SelectionFlag.SingleSelection)
-            coleccionCertificados = columna
+            coleccionCertificados = System.Security.Cryptography.X509Certificates.X509Certificate2UI.SelectFromCollection(coleccionCertificados, "Certificates", "Seleccione un Certificado", System.Security.Cryptography.X509Certificates.X509SelectionFlag.SingleSelection)
         End If
 
         Dim numCertificados As Integer = coleccionCertificados.Count
@@ -655,7 +654,7 @@ Friend Class clsPrinoniaPDF
         'OBTENER EL CERTIFICADO DEL EMISOR PARA MIRAR SI ES VALIDO
 
         Dim certificateID As Org.BouncyCastle.Ocsp.CertificateID
-        certificateID = New Org.BouncyCastle.Ocsp.CertificateID("1.3.14.3.2.26", x509CertificadoEmisor, x509Certificado.SerialNumber)
+        certificateID = New Org.BouncyCastle.Ocsp.CertificateID(Org.BouncyCastle.Ocsp.CertificateID.HashSha1, x509CertificadoEmisor, x509Certificado.SerialNumber)
 
         Dim ocspReqGenerator As Org.BouncyCastle.Ocsp.OcspReqGenerator
         ocspReqGenerator = New Org.BouncyCastle.Ocsp.OcspReqGenerator()
@@ -935,9 +934,7 @@ Friend Class clsPrinoniaPDF
         Dim bufer As Byte()
         Dim bytes As Byte()
         Dim sofStamper As PdfStamper
-        Dim sTiempoTemp As String
 
-        sTiempoTemp = System.Environment.GetEnvironmentVariable("Temp") & "\" & Guid.NewGuid.ToString & ".PDF"
         PdfReader.AllowOpenWithFullPermissions = True
         sofReader = New PdfReader(strFichero)
         ' The library leaves the destination open after signing, so it is closed below.
@@ -1029,7 +1026,6 @@ Friend Class clsPrinoniaPDF
         dic.Put(PdfName.CONTENTS, New PdfString(outc).SetHexWriting(True))
         appearance.Close(dic)
         fsDestino.Close()
-        If System.IO.File.Exists(sTiempoTemp) Then System.IO.File.Delete(sTiempoTemp)
         '==========================================================
         '==================  FIRMADO FIRMA INVISIBLE ===============
         '==========================================================
@@ -1052,9 +1048,7 @@ Friend Class clsPrinoniaPDF
         Dim bufer As Byte()
         Dim bytes As Byte()
         Dim sofStamper As PdfStamper
-        Dim sTiempoTemp As String
 
-        sTiempoTemp = System.Environment.GetEnvironmentVariable("Temp") & "\" & Guid.NewGuid.ToString & ".PDF"
         sofReader = New PdfReader(strFichero)
         ' The library leaves the destination open after signing, so it is closed below.
         Dim fsDestino As New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write)
@@ -1145,7 +1139,6 @@ Friend Class clsPrinoniaPDF
         dic.Put(PdfName.CONTENTS, New PdfString(outc).SetHexWriting(True))
         appearance.Close(dic)
         fsDestino.Close()
-        If System.IO.File.Exists(sTiempoTemp) Then System.IO.File.Delete(sTiempoTemp)
         '==========================================================
         '==================  FIRMADO FIRMA INVISIBLE ===============
         '==========================================================
@@ -1167,9 +1160,7 @@ Friend Class clsPrinoniaPDF
         Dim bufer As Byte()
         Dim bytes As Byte()
         Dim sofStamper As PdfStamper
-        Dim sTiempoTemp As String
 
-        sTiempoTemp = System.Environment.GetEnvironmentVariable("Temp") & "\" & Guid.NewGuid.ToString & ".PDF"
         sofReader = New PdfReader(strFichero)
         ' The library leaves the destination open after signing, so it is closed below.
         Dim fsDestino As New FileStream(strDocumentoDestino, FileMode.Create, FileAccess.Write)
@@ -1257,7 +1248,6 @@ Friend Class clsPrinoniaPDF
         dic.Put(PdfName.CONTENTS, New PdfString(outc).SetHexWriting(True))
         appearance.Close(dic)
         fsDestino.Close()
-        If System.IO.File.Exists(sTiempoTemp) Then System.IO.File.Delete(sTiempoTemp)
         '==========================================================
         '==================  FIRMADO FIRMA INVISIBLE ===============
         '==========================================================

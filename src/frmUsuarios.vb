@@ -46,12 +46,8 @@ Public Class frmUsuarios
 
         ' A Detached row is new and gets added before writing. A row found in the file is written
         ' whatever its state.
-        If rwUsuario.RowState = DataRowState.Detached Then
-            Tbl.Rows.Add(rwUsuario)
-            dsConfig.WriteXml(New FileInfo(Application.ExecutablePath).DirectoryName & "\Configuracion.xml")
-        Else
-            dsConfig.WriteXml(New FileInfo(Application.ExecutablePath).DirectoryName & "\Configuracion.xml")
-        End If
+        If rwUsuario.RowState = DataRowState.Detached Then Tbl.Rows.Add(rwUsuario)
+        dsConfig.WriteXml(New FileInfo(Application.ExecutablePath).DirectoryName & "\Configuracion.xml")
         CargaGrid()
     End Sub
 

@@ -138,9 +138,7 @@ Module macFunciones
 
     Public Sub bolLimpia()
         Try
-            Dim strArchivoFirmado As String
             Dim strArchivoOriginalSinImagen As String
-            strArchivoFirmado = Guid.NewGuid.ToString
             strArchivoOriginalSinImagen = Guid.NewGuid.ToString
             Try
                 Dim arrayArchivos As String() = Directory.GetFiles(New FileInfo(Application.ExecutablePath).DirectoryName, "*.ADATEMP")

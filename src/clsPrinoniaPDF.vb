@@ -613,12 +613,12 @@ Friend Class clsPrinoniaPDF
 
         Dim numCertificados As Integer = coleccionCertificados.Count
         If (numCertificados > 0) Then
-            Dim columna As System.Security.Cryptography.X509Certificates.X509Certificate2Enumerator = coleccionCertificados.GetEnumerator
+            Dim enumerador As System.Security.Cryptography.X509Certificates.X509Certificate2Enumerator = coleccionCertificados.GetEnumerator
             For indice As Integer = 0 To (numCertificados - 1)
                 Dim Selecionado As String = coleccionCertificados.Item(indice).Issuer
-                columna.MoveNext()
+                enumerador.MoveNext()
                 If InStr(Selecionado, strCliente) > 0 Then
-                    certificado = columna.Current
+                    certificado = enumerador.Current
                     Exit For
                 End If
             Next
@@ -728,7 +728,7 @@ Friend Class clsPrinoniaPDF
         http_serv.Close()
 
         Dim stream As System.IO.Stream
-        Dim s2 As System.Net.HttpWebRequest
+        Dim request As System.Net.HttpWebRequest
         Dim response As System.Net.HttpWebResponse
         Dim ocspResp As Org.BouncyCastle.Ocsp.OcspResp
         Dim basicOcspResp As Org.BouncyCastle.Ocsp.BasicOcspResp
@@ -739,17 +739,17 @@ Friend Class clsPrinoniaPDF
             ocspReq = generateOCSPRequest(certificado, caCertificado)
 
             ' Start the connection
-            s2 = DirectCast(System.Net.WebRequest.Create(strHttpOCST), System.Net.HttpWebRequest)
-            s2.ContentType = "application/ocsp-request"
-            s2.Accept = "application/ocsp-response"
-            s2.Method = "POST"
+            request = DirectCast(System.Net.WebRequest.Create(strHttpOCST), System.Net.HttpWebRequest)
+            request.ContentType = "application/ocsp-request"
+            request.Accept = "application/ocsp-response"
+            request.Method = "POST"
             ' Get the output stream and write the request to it
-            stream = s2.GetRequestStream()
+            stream = request.GetRequestStream()
             stream.Write(ocspReq.GetEncoded(), 0, ocspReq.GetEncoded().Length)
             stream.Flush()
             stream.Close()
 
-            response = DirectCast(s2.GetResponse(), System.Net.HttpWebResponse)
+            response = DirectCast(request.GetResponse(), System.Net.HttpWebResponse)
             ocspResp = New Org.BouncyCastle.Ocsp.OcspResp(response.GetResponseStream())
             response.Close()
 
@@ -815,12 +815,12 @@ Friend Class clsPrinoniaPDF
         Dim bolSalir As Boolean
         Dim intIdx As Integer
         Dim strCaracter As String
-        Dim intPrimero As String
-        Dim intUltimo As String
+        Dim strPrimero As String
+        Dim strUltimo As String
 
         strQuitarGuiones = ""
-        intPrimero = ""
-        intUltimo = ""
+        strPrimero = ""
+        strUltimo = ""
         strCaracter = ""
         intIdx = 0
         bolSalir = False
@@ -830,22 +830,22 @@ Friend Class clsPrinoniaPDF
             strCaracter = Trim(Mid(strCadena, I, 1))
             Select Case strCaracter
                 Case ","
-                    If Not intPrimero = "" Then
+                    If Not strPrimero = "" Then
                         strQuitarGuiones = strQuitarGuiones & ","
 
-                        If Not intUltimo = "" Then
-                            For intIdx = Val(intPrimero) + 1 To Val(intUltimo)
+                        If Not strUltimo = "" Then
+                            For intIdx = Val(strPrimero) + 1 To Val(strUltimo)
                                 strQuitarGuiones = strQuitarGuiones & intIdx & ","
                             Next
                         End If
                     Else
-                        If Not intUltimo = "" Then
-                            strQuitarGuiones = strQuitarGuiones & intUltimo & ","
+                        If Not strUltimo = "" Then
+                            strQuitarGuiones = strQuitarGuiones & strUltimo & ","
                         End If
                     End If
 
-                    intUltimo = ""
-                    intPrimero = ""
+                    strUltimo = ""
+                    strPrimero = ""
                     bolSalir = False
                 Case "-"
                     'Si ya hemos metido las dos cadenas salir
@@ -857,9 +857,9 @@ Friend Class clsPrinoniaPDF
                 Case Else
                     If IsNumeric(strCaracter) Then
                         If bolSalir Then
-                            intUltimo = intUltimo & strCaracter
+                            strUltimo = strUltimo & strCaracter
                         Else
-                            intPrimero = intPrimero & strCaracter
+                            strPrimero = strPrimero & strCaracter
                             strQuitarGuiones = strQuitarGuiones & strCaracter
                         End If
                     Else
@@ -870,22 +870,22 @@ Friend Class clsPrinoniaPDF
 
         Next I
 
-        If Not intPrimero = "" Then
+        If Not strPrimero = "" Then
             strQuitarGuiones = strQuitarGuiones & ","
 
-            If Not intUltimo = "" Then
-                For intIdx = Val(intPrimero) + 1 To Val(intUltimo)
+            If Not strUltimo = "" Then
+                For intIdx = Val(strPrimero) + 1 To Val(strUltimo)
                     strQuitarGuiones = strQuitarGuiones & intIdx & ","
                 Next
             End If
         Else
-            If Not intUltimo = "" Then
-                strQuitarGuiones = strQuitarGuiones & intUltimo & ","
+            If Not strUltimo = "" Then
+                strQuitarGuiones = strQuitarGuiones & strUltimo & ","
             End If
         End If
 
-        intUltimo = ""
-        intPrimero = ""
+        strUltimo = ""
+        strPrimero = ""
         bolSalir = False
 
         If Right(strQuitarGuiones, 1) = "," Then
@@ -896,7 +896,7 @@ Friend Class clsPrinoniaPDF
         macFunciones.bolLimpia()
 
         Dim coleccionCertificados As Security.Cryptography.X509Certificates.X509Certificate2Collection
-        Dim columna As Security.Cryptography.X509Certificates.X509Certificate2Enumerator
+        Dim enumerador As Security.Cryptography.X509Certificates.X509Certificate2Enumerator
         Dim selecciondo As System.Security.Cryptography.X509Certificates.X509Certificate2Collection = Nothing
 
 
@@ -904,11 +904,11 @@ Friend Class clsPrinoniaPDF
         store.Open(Security.Cryptography.X509Certificates.OpenFlags.ReadOnly)
         coleccionCertificados = store.Certificates
         selecciondo = Security.Cryptography.X509Certificates.X509Certificate2UI.SelectFromCollection(coleccionCertificados, "Certificados Instalados", "Seleccione el certificado instalado para proceder al firmado del documento PDF.", System.Security.Cryptography.X509Certificates.X509SelectionFlag.SingleSelection)
-        columna = selecciondo.GetEnumerator
+        enumerador = selecciondo.GetEnumerator
         For I As Integer = 0 To coleccionCertificados.Count - 1
-            columna.MoveNext()
+            enumerador.MoveNext()
             If InStr(coleccionCertificados.Item(I).Issuer, "") > 0 Then
-                x509PideCertificado = columna.Current
+                x509PideCertificado = enumerador.Current
                 Exit For
             End If
         Next
@@ -1269,7 +1269,7 @@ Friend Class clsPrinoniaPDF
         http_serv.Close()
 
         Dim stream As System.IO.Stream
-        Dim s2 As System.Net.HttpWebRequest
+        Dim request As System.Net.HttpWebRequest
         Dim response As System.Net.HttpWebResponse
         Dim ocspResp As Org.BouncyCastle.Ocsp.OcspResp
         Dim basicOcspResp As Org.BouncyCastle.Ocsp.BasicOcspResp
@@ -1280,17 +1280,17 @@ Friend Class clsPrinoniaPDF
             ocspReq = generateOCSPRequest(certificado, caCertificado)
 
             ' Start the connection
-            s2 = DirectCast(System.Net.WebRequest.Create(strHttpOCST), System.Net.HttpWebRequest)
-            s2.ContentType = "application/ocsp-request"
-            s2.Accept = "application/ocsp-response"
-            s2.Method = "POST"
+            request = DirectCast(System.Net.WebRequest.Create(strHttpOCST), System.Net.HttpWebRequest)
+            request.ContentType = "application/ocsp-request"
+            request.Accept = "application/ocsp-response"
+            request.Method = "POST"
             ' Get the output stream and write the request to it
-            stream = s2.GetRequestStream()
+            stream = request.GetRequestStream()
             stream.Write(ocspReq.GetEncoded(), 0, ocspReq.GetEncoded().Length)
             stream.Flush()
             stream.Close()
 
-            response = DirectCast(s2.GetResponse(), System.Net.HttpWebResponse)
+            response = DirectCast(request.GetResponse(), System.Net.HttpWebResponse)
             ocspResp = New Org.BouncyCastle.Ocsp.OcspResp(response.GetResponseStream())
             response.Close()
 

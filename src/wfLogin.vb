@@ -1,10 +1,10 @@
 Imports System.Windows.Forms
 
-''' <summary>
-''' Closes every open form, so the tool ends straight from the welcome screen.
-''' </summary>
 Public Class wfLogin
 
+    ''' <summary>
+    ''' Closes every open form, so the tool ends straight from the welcome screen.
+    ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Application.Exit()
     End Sub
